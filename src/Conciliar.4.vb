@@ -1,7 +1,7 @@
 Imports Excel = Microsoft.Office.Interop.Excel
 
 
-Module Conciliar
+Partial Module Conciliar
 
     Sub Referencias()
         ' The Exit Sub inside means the body runs at most once, and only while seguir is True.
