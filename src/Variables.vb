@@ -3,7 +3,7 @@ Imports Excel = Microsoft.Office.Interop.Excel
 ''' <summary>
 ''' State shared by the procedures. The dialog, the worksheet functions, the Mayor Contable and Lista
 ''' sheets and their cells are bound the first time any name here is used; a missing sheet then raises
-''' the TypeInitializationException that the ribbon and Excepciones catch.
+''' the TypeInitializationException that the ribbon's buttons catch.
 ''' </summary>
 Module Variables
     Public parametro As New FormParametros

@@ -88,7 +88,7 @@ Public Class Ventana
         actualizando = True
         hojas.TabPages.Clear()
         For Each hoja As ClosedXML.Excel.IXLWorksheet In Workbook.Libro.Worksheets.OrderBy(Function(h) h.Position)
-            Dim rejilla As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False}
+            Dim rejilla As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .RowHeadersWidth = 50}
             Dim usado As ClosedXML.Excel.IXLRange = hoja.RangeUsed(ClosedXML.Excel.XLCellsUsedOptions.Contents)
             If usado IsNot Nothing Then
                 Dim columnas As Integer = usado.LastColumn().ColumnNumber()

@@ -322,11 +322,12 @@ Namespace Microsoft.Office.Interop.Excel
                 Case XLDataType.DateTime : Return v.GetDateTime()
                 Case XLDataType.TimeSpan : Return v.GetTimeSpan().TotalDays
             End Select
-            Dim codigos As New Dictionary(Of XLError, Integer) From {
-                {XLError.NullValue, 2000}, {XLError.DivisionByZero, 2007}, {XLError.IncompatibleValue, 2015}, {XLError.CellReference, 2023},
-                {XLError.NameNotRecognized, 2029}, {XLError.NumberInvalid, 2036}, {XLError.NoValueAvailable, 2042}}
             Return PrimerError - 2000 + codigos(v.GetError())
         End Function
+
+        Private Shared ReadOnly codigos As New Dictionary(Of XLError, Integer) From {
+            {XLError.NullValue, 2000}, {XLError.DivisionByZero, 2007}, {XLError.IncompatibleValue, 2015}, {XLError.CellReference, 2023},
+            {XLError.NameNotRecognized, 2029}, {XLError.NumberInvalid, 2036}, {XLError.NoValueAvailable, 2042}}
 
         ''' <summary>The code of #NULL!, the first of Excel's error values (#N/A is PrimerError + 42).</summary>
         Friend Const PrimerError As Integer = -2146826288
@@ -385,7 +386,10 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public WriteOnly Property Pattern As XlPattern
             Set(value As XlPattern)
-                If value = XlPattern.xlPatternNone Then rango.Estilo.Fill.PatternType = XLFillPatternValues.None
+                If value <> XlPattern.xlPatternNone Then Return
+                For Each celda As IXLCell In rango.XL.CellsUsed(XLCellsUsedOptions.All)
+                    celda.Style.Fill.PatternType = XLFillPatternValues.None
+                Next
             End Set
         End Property
 

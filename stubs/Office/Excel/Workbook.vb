@@ -9,7 +9,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property Application As Application
         ''' <summary>The ClosedXML workbook that holds the cells.</summary>
         Public ReadOnly Property Libro As XLWorkbook
-        Public ReadOnly Property Ruta As String
+        Private ReadOnly ruta As String
         Public ReadOnly Property Worksheets As Sheets
         Friend Activa As Worksheet
         Private ReadOnly hojas As New Dictionary(Of IXLWorksheet, Worksheet)
@@ -17,7 +17,7 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>Opens the file, or a new workbook with one empty sheet when it does not exist.</summary>
         Public Sub New(aplicacion As Application, ruta As String)
             Application = aplicacion
-            Me.Ruta = ruta
+            Me.ruta = ruta
             If File.Exists(ruta) Then
                 Libro = New XLWorkbook(ruta)
             Else
@@ -46,7 +46,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
 
         Public Sub Save()
-            Libro.SaveAs(Ruta)
+            Libro.SaveAs(ruta)
         End Sub
 
         ''' <summary>The one Worksheet object of a ClosedXML sheet, so that its Sort keeps its fields.</summary>
