@@ -11,6 +11,7 @@ Public Class Reglas
 
     <Theory>
     <InlineData("texto", "Hay 1 celda(s) en Debe o Haber con dato(s) no numérico(s) en la hoja Mayor Contable")>
+    <InlineData("error", "Hay 1 celda(s) en Debe o Haber con dato(s) no numérico(s) en la hoja Mayor Contable")>
     <InlineData("ambos", "Hay 1 celda(s) con dato(s) en Debe y Haber en la hoja Mayor Contable")>
     <InlineData("negativo", "Hay 1 celda(s) con dato(s) negativos en Debe o Haber en la hoja Mayor Contable")>
     <InlineData("columnaJ", "Hay datos fuera de rango en la hoja Mayor Contable")>
@@ -23,6 +24,7 @@ Public Class Reglas
         Dim asientos = Hoja("Mayor Contable")
         Select Case caso
             Case "texto" : asientos.Cell(8, 5).Value = "abc"
+            Case "error" : asientos.Cell(8, 5).Value = ClosedXML.Excel.XLError.NoValueAvailable
             Case "ambos" : asientos.Cell(2, 6).Value = 5
             Case "negativo" : asientos.Cell(8, 5).Value = -5
             Case "columnaJ" : asientos.Cell(3, 10).Value = "x"

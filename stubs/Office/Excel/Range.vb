@@ -345,6 +345,8 @@ Namespace Microsoft.Office.Interop.Excel
                 celda.Value = CBool(v)
             ElseIf TypeOf v Is Date Then
                 celda.Value = CDate(v)
+            ElseIf EsError(v) Then
+                celda.Value = codigos.First(Function(c) PrimerError - 2000 + c.Value = CInt(v)).Key
             Else
                 celda.Value = CDbl(v)
             End If
