@@ -16,6 +16,7 @@ Partial Module Conciliar
 
                 'Preparar para impresión
                 HojaLista.PageSetup.PaperSize = Excel.XlPaperSize.xlPaperLetter
+                HojaLista.PageSetup.Zoom = False
                 HojaLista.PageSetup.FitToPagesWide = 1
                 ' This allows one page wide and up to 800 pages tall, so width is the only real
                 ' limit on scaling.
@@ -47,6 +48,7 @@ Partial Module Conciliar
 
             'Preparar para impresión
             HojaMayor.PageSetup.PaperSize = Excel.XlPaperSize.xlPaperLetter
+            HojaMayor.PageSetup.Zoom = False
             HojaMayor.PageSetup.FitToPagesWide = 1
             HojaMayor.PageSetup.FitToPagesTall = 800
             HojaMayor.PageSetup.PrintTitleRows = "$1:$1"
@@ -75,6 +77,7 @@ Partial Module Conciliar
 
             'Preparar para impresión
             Conciliados.PageSetup.PaperSize = Excel.XlPaperSize.xlPaperLetter
+            Conciliados.PageSetup.Zoom = False
             Conciliados.PageSetup.FitToPagesWide = 1
             Conciliados.PageSetup.FitToPagesTall = 800
             Conciliados.PageSetup.PrintTitleRows = "$1:$1"
@@ -101,6 +104,7 @@ Partial Module Conciliar
 
             'Preparar para impresión
             NoConciliados.PageSetup.PaperSize = Excel.XlPaperSize.xlPaperLetter
+            NoConciliados.PageSetup.Zoom = False
             NoConciliados.PageSetup.FitToPagesWide = 1
             NoConciliados.PageSetup.FitToPagesTall = 800
 

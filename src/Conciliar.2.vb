@@ -208,9 +208,8 @@ Partial Module Conciliar
                                     HojaMayor.Range("I" & Globals.ThisWorkbook.Application.Rows.Count).End(XlDirection.xlUp).Row)
 
             x = 0
-            ' These checks run only when the last used row is 3 or more; with a single data row in
-            ' row 2 they are skipped.
-            If totalfilas > 2 Then
+            ' These checks run only when there is a data row below the header.
+            If totalfilas > 1 Then
                 For i = 2 To totalfilas
                     ' Text in Debe or Haber stops the run here, before any row is deleted, so text
                     ' there never reaches the deletion passes below.
@@ -317,7 +316,7 @@ Partial Module Conciliar
             Next
 
             x = 0
-            If totalfilas > 2 Then
+            If totalfilas > 1 Then
                 For i = 2 To totalfilas
                     If Not IsNumeric(celdaMayor(i, 5).value) Or Not IsNumeric(celdaMayor(i, 6).value) Then
                         x = x + 1
@@ -332,7 +331,7 @@ Partial Module Conciliar
             End If
 
             x = 0
-            If totalfilas > 2 Then
+            If totalfilas > 1 Then
                 For i = 2 To totalfilas
                     ' Error values such as #N/A in Debe or Haber are counted here.
                     If formula.IsError(celdaMayor(i, 5)) Or formula.IsError(celdaMayor(i, 6)) Then
@@ -348,7 +347,7 @@ Partial Module Conciliar
             End If
 
             x = 0
-            If totalfilas > 2 Then
+            If totalfilas > 1 Then
                 For i = 2 To totalfilas
                     ' Any row that still has a non-zero value on both sides is counted. After the
                     ' zero fill above, a valid row has its amount on one side and 0 on the other.
@@ -365,7 +364,7 @@ Partial Module Conciliar
             End If
 
             x = 0
-            If totalfilas > 2 Then
+            If totalfilas > 1 Then
                 For i = 2 To totalfilas
                     ' Negative amounts in either column stop the run.
                     If celdaMayor(i, 5).value < 0 Or celdaMayor(i, 6).value < 0 Then
@@ -381,7 +380,7 @@ Partial Module Conciliar
             End If
 
             x = 0
-            If totalfilas > 2 Then
+            If totalfilas > 1 Then
                 For i = 2 To totalfilas
                     ' An error value in the date column is reported as a non-date entry.
                     If formula.IsError(celdaMayor(i, 1)) Then
@@ -397,7 +396,7 @@ Partial Module Conciliar
             End If
 
             x = 0
-            If totalfilas > 2 Then
+            If totalfilas > 1 Then
                 For i = 2 To totalfilas
                     ' A blank date is allowed; only a date cell that holds something that is not a
                     ' date is counted.
@@ -414,7 +413,7 @@ Partial Module Conciliar
             End If
 
             x = 0
-            If totalfilas > 2 Then
+            If totalfilas > 1 Then
                 For i = 2 To totalfilas
                     If formula.IsError(celdaMayor(i, 7)) Then
                         x = x + 1
@@ -428,7 +427,7 @@ Partial Module Conciliar
                 End If
             End If
 
-            If totalfilas > 2 Then
+            If totalfilas > 1 Then
                 For i = 2 To totalfilas
                     ' A blank Saldo is set to 0 before the numeric check below, so an empty
                     ' balance passes and a text balance does not.
@@ -439,7 +438,7 @@ Partial Module Conciliar
             End If
 
             x = 0
-            If totalfilas > 2 Then
+            If totalfilas > 1 Then
                 For i = 2 To totalfilas
                     If Not IsNumeric(celdaMayor(i, 7).value) Then
                         x = x + 1
@@ -454,7 +453,7 @@ Partial Module Conciliar
             End If
 
             x = 0
-            If totalfilas > 2 Then
+            If totalfilas > 1 Then
                 For i = 2 To totalfilas
                     If formula.IsError(celdaMayor(i, 8)) Or formula.IsError(celdaMayor(i, 9)) Then
                         x = x + 1
@@ -498,7 +497,7 @@ Partial Module Conciliar
                 totalfilas = formula.Max(HojaLista.Range("A" & Globals.ThisWorkbook.Application.Rows.Count).End(XlDirection.xlUp).Row,
                                     HojaLista.Range("B" & Globals.ThisWorkbook.Application.Rows.Count).End(XlDirection.xlUp).Row)
 
-                If totalfilas > 2 Then
+                If totalfilas > 1 Then
                     For i = 2 To totalfilas
                         If formula.IsError(celdaLista(i, 1)) Or formula.IsError(celdaLista(i, 2)) Then
                             x = x + 1

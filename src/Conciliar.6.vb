@@ -40,7 +40,7 @@ Partial Module Conciliar
                     Globals.ThisWorkbook.Worksheets("Conciliados").Select()
                     wsConciliados(i, 10).value = wsConciliados(i, 6).value
                     ' Int rounds toward negative infinity, so 12.7 gives 12 and -12.3 gives -13.
-                    wsConciliados(i, 11).value = Int(wsConciliados(i, 6).value)
+                    wsConciliados(i, 11).value = Int(CDbl(wsConciliados(i, 6).value))
                 Else
                     Globals.ThisWorkbook.Worksheets("Conciliados").Select()
                     wsConciliados(i, 10).value = wsConciliados(i, 5).value

@@ -10,6 +10,8 @@ Module PrepararLibro
 
         While seguir = True
 
+            ' Both toggles act on Mayor Contable, the sheet that Limpieza leaves active.
+            HojaMayor.Select()
             Filtros()
 
             Limpieza()
@@ -168,25 +170,27 @@ Module PrepararLibro
 
                         ' A row is removed when each of its two amount cells is either empty or
                         ' zero. The four branches cover every pairing of empty and zero.
+                        ' Zero is written "0": a number is still compared as a number, and a text
+                        ' reference compares as text instead of failing to convert.
                         If Globals.ThisWorkbook.ActiveSheet.cells(i, 1).value = Nothing And Globals.ThisWorkbook.ActiveSheet.cells(i, 2).value = Nothing Then
 
                             seleccion = Globals.ThisWorkbook.ActiveSheet.cells(i, 1)
 
                             seleccion.EntireRow.delete
 
-                        ElseIf Globals.ThisWorkbook.ActiveSheet.cells(i, 1).value = 0 And Globals.ThisWorkbook.ActiveSheet.cells(i, 2).value = 0 Then
+                        ElseIf Globals.ThisWorkbook.ActiveSheet.cells(i, 1).value = "0" And Globals.ThisWorkbook.ActiveSheet.cells(i, 2).value = "0" Then
 
                             seleccion = Globals.ThisWorkbook.ActiveSheet.cells(i, 1)
 
                             seleccion.EntireRow.delete
 
-                        ElseIf Globals.ThisWorkbook.ActiveSheet.cells(i, 1).value = Nothing And Globals.ThisWorkbook.ActiveSheet.cells(i, 2).value = 0 Then
+                        ElseIf Globals.ThisWorkbook.ActiveSheet.cells(i, 1).value = Nothing And Globals.ThisWorkbook.ActiveSheet.cells(i, 2).value = "0" Then
 
                             seleccion = Globals.ThisWorkbook.ActiveSheet.cells(i, 1)
 
                             seleccion.EntireRow.delete
 
-                        ElseIf Globals.ThisWorkbook.ActiveSheet.cells(i, 1).value = 0 And Globals.ThisWorkbook.ActiveSheet.cells(i, 2).value = Nothing Then
+                        ElseIf Globals.ThisWorkbook.ActiveSheet.cells(i, 1).value = "0" And Globals.ThisWorkbook.ActiveSheet.cells(i, 2).value = Nothing Then
 
                             seleccion = Globals.ThisWorkbook.ActiveSheet.cells(i, 1)
 
@@ -234,26 +238,26 @@ Module PrepararLibro
 
                         ' Sheets other than Lista are treated as the ledger layout, with amounts
                         ' in columns E and F. The last row is still measured only on columns A to
-                        ' D.
+                        ' D. Zero is written "0" as in the Lista branch.
                         If Globals.ThisWorkbook.ActiveSheet.cells(i, 5).value = Nothing And Globals.ThisWorkbook.ActiveSheet.cells(i, 6).value = Nothing Then
 
                             seleccion = Globals.ThisWorkbook.ActiveSheet.cells(i, 5)
 
                             seleccion.EntireRow.delete
 
-                        ElseIf Globals.ThisWorkbook.ActiveSheet.cells(i, 5).value = 0 And Globals.ThisWorkbook.ActiveSheet.cells(i, 6).value = 0 Then
+                        ElseIf Globals.ThisWorkbook.ActiveSheet.cells(i, 5).value = "0" And Globals.ThisWorkbook.ActiveSheet.cells(i, 6).value = "0" Then
 
                             seleccion = Globals.ThisWorkbook.ActiveSheet.cells(i, 5)
 
                             seleccion.EntireRow.delete
 
-                        ElseIf Globals.ThisWorkbook.ActiveSheet.cells(i, 5).value = Nothing And Globals.ThisWorkbook.ActiveSheet.cells(i, 6).value = 0 Then
+                        ElseIf Globals.ThisWorkbook.ActiveSheet.cells(i, 5).value = Nothing And Globals.ThisWorkbook.ActiveSheet.cells(i, 6).value = "0" Then
 
                             seleccion = Globals.ThisWorkbook.ActiveSheet.cells(i, 5)
 
                             seleccion.EntireRow.delete
 
-                        ElseIf Globals.ThisWorkbook.ActiveSheet.cells(i, 5).value = 0 And Globals.ThisWorkbook.ActiveSheet.cells(i, 6).value = Nothing Then
+                        ElseIf Globals.ThisWorkbook.ActiveSheet.cells(i, 5).value = "0" And Globals.ThisWorkbook.ActiveSheet.cells(i, 6).value = Nothing Then
 
                             seleccion = Globals.ThisWorkbook.ActiveSheet.cells(i, 5)
 

@@ -37,6 +37,9 @@ Public Class RibbonConciliar
         Globals.ThisWorkbook.Application.EnableEvents = False
         Globals.ThisWorkbook.Save()
         Globals.ThisWorkbook.Application.DisplayAlerts = False
+        Dim separadorDecimal As String = Globals.ThisWorkbook.Application.DecimalSeparator
+        Dim separadorMiles As String = Globals.ThisWorkbook.Application.ThousandsSeparator
+        Dim separadoresDelSistema As Boolean = Globals.ThisWorkbook.Application.UseSystemSeparators
         Globals.ThisWorkbook.Application.DecimalSeparator = "."
         Globals.ThisWorkbook.Application.ThousandsSeparator = ","
         Globals.ThisWorkbook.Application.UseSystemSeparators = False
@@ -79,6 +82,9 @@ Public Class RibbonConciliar
             Globals.ThisWorkbook.Application.Calculation = Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationAutomatic
             Globals.ThisWorkbook.Application.EnableEvents = True
             Globals.ThisWorkbook.Application.DisplayAlerts = True
+            Globals.ThisWorkbook.Application.DecimalSeparator = separadorDecimal
+            Globals.ThisWorkbook.Application.ThousandsSeparator = separadorMiles
+            Globals.ThisWorkbook.Application.UseSystemSeparators = separadoresDelSistema
             Globals.ThisWorkbook.Save()
             Globals.ThisWorkbook.Application.Visible = True
         End Try
@@ -93,13 +99,12 @@ Public Class RibbonConciliar
             LimpiarLibro()
         Catch ex As System.TypeInitializationException
             FaltaHojas()
+        Finally
+            Globals.ThisWorkbook.Application.ScreenUpdating = True
+            Globals.ThisWorkbook.Application.Calculation = Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationAutomatic
+            Globals.ThisWorkbook.Application.EnableEvents = True
+            Globals.ThisWorkbook.Application.DisplayAlerts = True
         End Try
-        ' These restores sit after the Try, so they run only if LimpiarLibro returns or throws
-        ' TypeInitializationException.
-        Globals.ThisWorkbook.Application.ScreenUpdating = True
-        Globals.ThisWorkbook.Application.Calculation = Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationAutomatic
-        Globals.ThisWorkbook.Application.EnableEvents = True
-        Globals.ThisWorkbook.Application.DisplayAlerts = True
     End Sub
 
     Private Sub ButtonEliminarFilas_Click(sender As Object, e As RibbonControlEventArgs) Handles ButtonEliminarFilas.Click
@@ -107,12 +112,14 @@ Public Class RibbonConciliar
         Globals.ThisWorkbook.Application.Calculation = Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationManual
         Globals.ThisWorkbook.Application.EnableEvents = False
         Globals.ThisWorkbook.Application.DisplayAlerts = False
-        ' There is no Try here, so an exception skips the restore lines below.
-        EliminarFilasVacias()
-        Globals.ThisWorkbook.Application.ScreenUpdating = True
-        Globals.ThisWorkbook.Application.Calculation = Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationAutomatic
-        Globals.ThisWorkbook.Application.EnableEvents = True
-        Globals.ThisWorkbook.Application.DisplayAlerts = True
+        Try
+            EliminarFilasVacias()
+        Finally
+            Globals.ThisWorkbook.Application.ScreenUpdating = True
+            Globals.ThisWorkbook.Application.Calculation = Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationAutomatic
+            Globals.ThisWorkbook.Application.EnableEvents = True
+            Globals.ThisWorkbook.Application.DisplayAlerts = True
+        End Try
     End Sub
 
 End Class

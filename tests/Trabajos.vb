@@ -65,12 +65,19 @@ Public Class Trabajos
         LibroDeEjemplo()
         Ventana.Workbook.Libro.AddWorksheet("Conciliados")
         Ventana.Workbook.Libro.AddWorksheet("No Conciliados")
+        Dim excel = Ventana.Workbook.Application
+        excel.DecimalSeparator = ","
+        excel.ThousandsSeparator = "."
+        excel.UseSystemSeparators = True
 
         Dim mensaje As String = Assert.Single(Pulsar(Ventana.Cinta.ButtonConciliar))
 
         Assert.EndsWith("Terminó su periodo de prueba." & vbCr & "Contactarse con el proveedor" & vbCr & "soporte@proveedor.example", mensaje)
         Assert.False(Existe("Conciliados") Or Existe("No Conciliados"))
         Assert.Equal(10, Descripciones("Mayor Contable").Length)
+        ' The user's separators come back after the click.
+        Assert.Equal({",", "."}, {excel.DecimalSeparator, excel.ThousandsSeparator})
+        Assert.True(excel.UseSystemSeparators)
     End Sub
 
     <Fact>
@@ -124,10 +131,10 @@ Public Class Trabajos
         Assert.Empty(Pulsar(Ventana.Cinta.ButtonEliminarFilas))
         Assert.Equal({"Con debe", "Con haber"}, Descripciones("Mayor Contable"))
 
-        Lista({1001, 2002}, {Nothing, Nothing}, {0, 0}, {Nothing, 0}, {3003, Nothing})
+        Lista({1001, "ACME"}, {Nothing, Nothing}, {0, 0}, {Nothing, 0}, {"F-77", Nothing})
         Ventana.Workbook.Worksheets("Lista").Select()
         Assert.Empty(Pulsar(Ventana.Cinta.ButtonEliminarFilas))
-        Assert.Equal({1001.0, 3003.0}, Hoja("Lista").Column(1).CellsUsed().Skip(1).Select(Function(c) c.Value.GetNumber()))
+        Assert.Equal({"1001", "F-77"}, Hoja("Lista").Column(1).CellsUsed().Skip(1).Select(Function(c) c.GetString()))
         Assert.Equal(3, Hoja("Lista").LastRowUsed().RowNumber())
     End Sub
 
@@ -137,6 +144,7 @@ Public Class Trabajos
         Dim arranque = CType(dominio.CreateInstanceAndUnwrap(GetType(OtroArranque).Assembly.FullName, GetType(OtroArranque).FullName), OtroArranque)
         Assert.Contains("Conciliar_Mayor.Variables", Assert.Single(arranque.Abrir("Hoja1")))
         Assert.Equal({"ConciliarMayor: Debe haber la Hoja Lista y la Hoja Mayor Contable"}, arranque.Parametros())
+        Assert.True(arranque.EliminarFilasRestauraExcel())
         Assert.Equal({"Conciliar Mayor: Debe haber la Hoja Lista." & vbCr & "Se va crear la hoja de trabajo.",
                       "Conciliar Mayor: Debe haber la Hoja Mayor Contable." & vbCr & "Se va crear la hoja de trabajo."},
                      arranque.Limpiar())
@@ -155,6 +163,15 @@ Public Class OtroArranque
 
     Public Function Parametros() As String()
         Return Pulsar(Ventana.Cinta.ButtonParametros).ToArray()
+    End Function
+
+    ''' <summary>Clicks Eliminar filas vacías, which fails without the sheets, and tells whether Excel's
+    ''' settings came back.</summary>
+    Public Function EliminarFilasRestauraExcel() As Boolean
+        Pulsar(Ventana.Cinta.ButtonEliminarFilas)
+        With Ventana.Workbook.Application
+            Return .ScreenUpdating And .EnableEvents And .DisplayAlerts And .Calculation = Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationAutomatic
+        End With
     End Function
 
     Public Function Limpiar() As String()
