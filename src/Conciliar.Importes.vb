@@ -15,8 +15,8 @@ Partial Module Conciliar
 
             Globals.ThisWorkbook.Activate()
 
-            Dim wsConciliados As Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
-            Dim Hoja1 As Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
+            Dim celdas As Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
+            Dim conciliados As Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
 
             Globals.ThisWorkbook.Worksheets("Conciliados").Select()
 
@@ -36,28 +36,28 @@ Partial Module Conciliar
             For i = 2 To totalfilas
                 ' A blank E compares equal to 0, so the amount is taken from F. Rows with both E
                 ' and F blank or zero get a zero amount.
-                If wsConciliados(i, 5).value = 0 Then
+                If celdas(i, 5).value = 0 Then
                     Globals.ThisWorkbook.Worksheets("Conciliados").Select()
-                    wsConciliados(i, 10).value = wsConciliados(i, 6).value
+                    celdas(i, 10).value = celdas(i, 6).value
                     ' Int rounds toward negative infinity, so 12.7 gives 12 and -12.3 gives -13.
-                    wsConciliados(i, 11).value = Int(CDbl(wsConciliados(i, 6).value))
+                    celdas(i, 11).value = Int(CDbl(celdas(i, 6).value))
                 Else
                     Globals.ThisWorkbook.Worksheets("Conciliados").Select()
-                    wsConciliados(i, 10).value = wsConciliados(i, 5).value
-                    wsConciliados(i, 11).value = Int(wsConciliados(i, 5).value)
+                    celdas(i, 10).value = celdas(i, 5).value
+                    celdas(i, 11).value = Int(celdas(i, 5).value)
                 End If
             Next
 
             For i = 2 To totalfilas
                 ' The count includes the row itself, so it is at least 1. For K values 5, 5, 7, L
                 ' gets 2, 2, 1.
-                wsConciliados(i, 12).value = formula.CountIf(Hoja1.Range(wsConciliados(2, 11), wsConciliados(totalfilas, 11)), wsConciliados(i, 11).value)
+                celdas(i, 12).value = formula.CountIf(conciliados.Range(celdas(2, 11), celdas(totalfilas, 11)), celdas(i, 11).value)
                 Globals.ThisWorkbook.Worksheets("Conciliados").Select()
             Next
 
 
-            wsConciliados = Nothing
-            Hoja1 = Nothing
+            celdas = Nothing
+            conciliados = Nothing
 
             Exit Do
 
@@ -71,29 +71,29 @@ Partial Module Conciliar
 
             Globals.ThisWorkbook.Activate()
 
-            Dim Hoja1 As Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
+            Dim conciliados As Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
 
             Globals.ThisWorkbook.Worksheets("Conciliados").Select()
 
-            Hoja1.Columns("A:N").select
+            conciliados.Columns("A:N").select
 
-            With Hoja1.Sort
+            With conciliados.Sort
                 ' Sort fields stay on the sheet between calls, so old ones are removed first so
                 ' they are not added again.
                 .SortFields.Clear()
                 ' J and K are filled by InsertarNumeros, so entries with the same amount end up
                 ' next to each other.
-                .SortFields.Add(Hoja1.Columns("J:J"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
-                .SortFields.Add(Hoja1.Columns("K:K"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
-                .SortFields.Add(Hoja1.Columns("A:A"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
-                .SortFields.Add(Hoja1.Columns("B:B"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
-                .SortFields.Add(Hoja1.Columns("H:H"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
-                .SortFields.Add(Hoja1.Columns("I:I"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
-                .SortFields.Add(Hoja1.Columns("F:F"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
-                .SortFields.Add(Hoja1.Columns("C:C"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
+                .SortFields.Add(conciliados.Columns("J:J"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
+                .SortFields.Add(conciliados.Columns("K:K"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
+                .SortFields.Add(conciliados.Columns("A:A"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
+                .SortFields.Add(conciliados.Columns("B:B"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
+                .SortFields.Add(conciliados.Columns("H:H"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
+                .SortFields.Add(conciliados.Columns("I:I"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
+                .SortFields.Add(conciliados.Columns("F:F"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
+                .SortFields.Add(conciliados.Columns("C:C"), Order:=XlSortOrder.xlAscending, DataOption:=XlSortDataOption.xlSortNormal)
                 ' The range covers A to N so the helper columns move with their rows. Row 1 stays
                 ' in place as the header.
-                .SetRange(Hoja1.Columns("A:N"))
+                .SetRange(conciliados.Columns("A:N"))
                 .Header = XlYesNoGuess.xlYes
                 .MatchCase = False
                 .Orientation = XlSortOrientation.xlSortColumns
@@ -101,7 +101,7 @@ Partial Module Conciliar
                 .Apply()
             End With
 
-            Hoja1 = Nothing
+            conciliados = Nothing
 
             Exit Do
 

@@ -2,11 +2,7 @@ Partial Module Conciliar
     Public Sub PorVerificar()
         If seguir = True Then
             Globals.ThisWorkbook.Activate()
-            Dim seleccioncopia1 As Microsoft.Office.Interop.Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
-            Dim contador As Long = 0
-            Dim cambiocontador As Boolean = False
-
-            Dim hojasiguiente As Microsoft.Office.Interop.Excel.Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
+            Dim celdas As Microsoft.Office.Interop.Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
             Globals.ThisWorkbook.Worksheets("Conciliados").Select
 
             ' The last row is the lowest nonempty row across columns A to I; columns J and M are
@@ -14,7 +10,7 @@ Partial Module Conciliar
             totalfilas = formula.Max(Globals.ThisWorkbook.Worksheets("Conciliados").Range("A" & Globals.ThisWorkbook.Application.Rows.Count).End(Microsoft.Office.Interop.Excel.XlDirection.xlUp).Row(), Globals.ThisWorkbook.Worksheets("Conciliados").Range("B" & Globals.ThisWorkbook.Application.Rows.Count).End(Microsoft.Office.Interop.Excel.XlDirection.xlUp).Row(), Globals.ThisWorkbook.Worksheets("Conciliados").Range("C" & Globals.ThisWorkbook.Application.Rows.Count).End(Microsoft.Office.Interop.Excel.XlDirection.xlUp).Row(), Globals.ThisWorkbook.Worksheets("Conciliados").Range("D" & Globals.ThisWorkbook.Application.Rows.Count).End(Microsoft.Office.Interop.Excel.XlDirection.xlUp).Row(), Globals.ThisWorkbook.Worksheets("Conciliados").Range("E" & Globals.ThisWorkbook.Application.Rows.Count).End(Microsoft.Office.Interop.Excel.XlDirection.xlUp).Row(), Globals.ThisWorkbook.Worksheets("Conciliados").Range("F" & Globals.ThisWorkbook.Application.Rows.Count).End(Microsoft.Office.Interop.Excel.XlDirection.xlUp).Row(), Globals.ThisWorkbook.Worksheets("Conciliados").Range("G" & Globals.ThisWorkbook.Application.Rows.Count).End(Microsoft.Office.Interop.Excel.XlDirection.xlUp).Row(), Globals.ThisWorkbook.Worksheets("Conciliados").Range("H" & Globals.ThisWorkbook.Application.Rows.Count).End(Microsoft.Office.Interop.Excel.XlDirection.xlUp).Row(), Globals.ThisWorkbook.Worksheets("Conciliados").Range("I" & Globals.ThisWorkbook.Application.Rows.Count).End(Microsoft.Office.Interop.Excel.XlDirection.xlUp).Row())
 
             For i = 2 To totalfilas
-                valorCelda1 = seleccioncopia1(i, 10).value
+                valorCelda1 = celdas(i, 10).value
                 Dim cantidadsuma As Long = 0
 
                 If valorCelda1 <> 0 Then
@@ -24,9 +20,9 @@ Partial Module Conciliar
                         ' ValorTolerancia of row i after rounding to cents, or when its J is zero
                         ' (x - J = x only when J = 0). Example: with J = 100.00 and tolerance
                         ' 0.05, 100.04 matches.
-                        If (formula.Round(Math.Abs(seleccioncopia1(j, 10).value - valorCelda1), 2) <= ValorTolerancia) Or (valorCelda1 - (seleccioncopia1(j, 10).value) = valorCelda1) Then
+                        If (formula.Round(Math.Abs(celdas(j, 10).value - valorCelda1), 2) <= ValorTolerancia) Or (valorCelda1 - (celdas(j, 10).value) = valorCelda1) Then
                             cantidadsuma = cantidadsuma + 1
-                        ElseIf (formula.Round(seleccioncopia1(j, 10).value - ValorTolerancia, 2)) > valorCelda1 Then
+                        ElseIf (formula.Round(celdas(j, 10).value - ValorTolerancia, 2)) > valorCelda1 Then
                             Exit For
                         End If
                     Next
@@ -40,7 +36,7 @@ Partial Module Conciliar
                         For j = i To filaprincipal
                             ' Any note in column M for any group row leaves the whole group
                             ' uncolored.
-                            If seleccioncopia1(j, 13).value <> Nothing Then
+                            If celdas(j, 13).value <> Nothing Then
                                 vacio = vacio + 1
                             End If
                         Next
@@ -52,9 +48,9 @@ Partial Module Conciliar
 
                                 ' Only nonzero debit cells (column E) filled with color index 3
                                 ' (red in the default palette) become 6 (yellow).
-                                If seleccioncopia1(j, 5).value <> 0 And seleccioncopia1(j, 5).Interior.ColorIndex = 3 Then
+                                If celdas(j, 5).value <> 0 And celdas(j, 5).Interior.ColorIndex = 3 Then
                                     Globals.ThisWorkbook.Worksheets("Conciliados").Select
-                                    seleccioncopia1(j, 5).interior.colorIndex = 6
+                                    celdas(j, 5).interior.colorIndex = 6
                                 End If
                             Next
                         End If
@@ -71,15 +67,15 @@ Partial Module Conciliar
             ' This second pass rebuilds the same groups and applies the rule to credit cells in
             ' column F.
             For i = 2 To totalfilas
-                valorCelda1 = seleccioncopia1(i, 10).value
+                valorCelda1 = celdas(i, 10).value
                 Dim cantidadsuma As Long = 0
 
                 If valorCelda1 <> 0 Then
 
                     For j = i + 1 To totalfilas
-                        If (formula.Round(Math.Abs(seleccioncopia1(j, 10).value - valorCelda1), 2) <= ValorTolerancia) Or (valorCelda1 - (seleccioncopia1(j, 10).value) = valorCelda1) Then
+                        If (formula.Round(Math.Abs(celdas(j, 10).value - valorCelda1), 2) <= ValorTolerancia) Or (valorCelda1 - (celdas(j, 10).value) = valorCelda1) Then
                             cantidadsuma = cantidadsuma + 1
-                        ElseIf (formula.Round(seleccioncopia1(j, 10).value - ValorTolerancia, 2)) > valorCelda1 Then
+                        ElseIf (formula.Round(celdas(j, 10).value - ValorTolerancia, 2)) > valorCelda1 Then
                             Exit For
                         End If
                     Next
@@ -89,7 +85,7 @@ Partial Module Conciliar
 
                     If filaprincipal <> i Then
                         For j = i To filaprincipal
-                            If seleccioncopia1(j, 13).value <> Nothing Then
+                            If celdas(j, 13).value <> Nothing Then
                                 vacio = vacio + 1
                             End If
                         Next
@@ -99,9 +95,9 @@ Partial Module Conciliar
                         If vacio = 0 Then
                             For j = i To filaprincipal
 
-                                If seleccioncopia1(j, 6).value <> 0 And seleccioncopia1(j, 6).Interior.ColorIndex = 3 Then
+                                If celdas(j, 6).value <> 0 And celdas(j, 6).Interior.ColorIndex = 3 Then
                                     Globals.ThisWorkbook.Worksheets("Conciliados").Select
-                                    seleccioncopia1(j, 6).interior.colorIndex = 6
+                                    celdas(j, 6).interior.colorIndex = 6
                                 End If
                             Next
                         End If
@@ -129,29 +125,28 @@ Partial Module Conciliar
     Public Sub OrdenarSumandos()
         If seguir = True And parametro6 = True Then
             Globals.ThisWorkbook.Activate()
-            Dim seleccioncopia1 As Microsoft.Office.Interop.Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
-            Dim hojasiguiente As Microsoft.Office.Interop.Excel.Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
+            Dim conciliados As Microsoft.Office.Interop.Excel.Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
             Globals.ThisWorkbook.Worksheets("Conciliados").Select
 
 
-            hojasiguiente.Columns("A:N").select
+            conciliados.Columns("A:N").select
             ' The sheet's Sort object keeps its fields between calls, so they are cleared before
             ' new keys are added.
-            hojasiguiente.Sort.SortFields.Clear
+            conciliados.Sort.SortFields.Clear
 
             ' Keys apply in the order added: M, H, I, E, A, then B, all ascending.
-            hojasiguiente.Sort.SortFields.Add(Key:=hojasiguiente.Columns("M:M"), SortOn:=Microsoft.Office.Interop.Excel.XlSortOn.xlSortOnValues, Order:=Microsoft.Office.Interop.Excel.XlSortOrder.xlAscending, DataOption:=Microsoft.Office.Interop.Excel.XlSortDataOption.xlSortNormal)
-            hojasiguiente.Sort.SortFields.Add(Key:=hojasiguiente.Columns("H:H"), SortOn:=Microsoft.Office.Interop.Excel.XlSortOn.xlSortOnValues, Order:=Microsoft.Office.Interop.Excel.XlSortOrder.xlAscending, DataOption:=Microsoft.Office.Interop.Excel.XlSortDataOption.xlSortNormal)
-            hojasiguiente.Sort.SortFields.Add(Key:=hojasiguiente.Columns("I:I"), SortOn:=Microsoft.Office.Interop.Excel.XlSortOn.xlSortOnValues, Order:=Microsoft.Office.Interop.Excel.XlSortOrder.xlAscending, DataOption:=Microsoft.Office.Interop.Excel.XlSortDataOption.xlSortNormal)
-            hojasiguiente.Sort.SortFields.Add(Key:=hojasiguiente.Columns("E:E"), SortOn:=Microsoft.Office.Interop.Excel.XlSortOn.xlSortOnValues, Order:=Microsoft.Office.Interop.Excel.XlSortOrder.xlAscending, DataOption:=Microsoft.Office.Interop.Excel.XlSortDataOption.xlSortNormal)
-            hojasiguiente.Sort.SortFields.Add(Key:=hojasiguiente.Columns("A:A"), SortOn:=Microsoft.Office.Interop.Excel.XlSortOn.xlSortOnValues, Order:=Microsoft.Office.Interop.Excel.XlSortOrder.xlAscending, DataOption:=Microsoft.Office.Interop.Excel.XlSortDataOption.xlSortNormal)
+            conciliados.Sort.SortFields.Add(Key:=conciliados.Columns("M:M"), SortOn:=Microsoft.Office.Interop.Excel.XlSortOn.xlSortOnValues, Order:=Microsoft.Office.Interop.Excel.XlSortOrder.xlAscending, DataOption:=Microsoft.Office.Interop.Excel.XlSortDataOption.xlSortNormal)
+            conciliados.Sort.SortFields.Add(Key:=conciliados.Columns("H:H"), SortOn:=Microsoft.Office.Interop.Excel.XlSortOn.xlSortOnValues, Order:=Microsoft.Office.Interop.Excel.XlSortOrder.xlAscending, DataOption:=Microsoft.Office.Interop.Excel.XlSortDataOption.xlSortNormal)
+            conciliados.Sort.SortFields.Add(Key:=conciliados.Columns("I:I"), SortOn:=Microsoft.Office.Interop.Excel.XlSortOn.xlSortOnValues, Order:=Microsoft.Office.Interop.Excel.XlSortOrder.xlAscending, DataOption:=Microsoft.Office.Interop.Excel.XlSortDataOption.xlSortNormal)
+            conciliados.Sort.SortFields.Add(Key:=conciliados.Columns("E:E"), SortOn:=Microsoft.Office.Interop.Excel.XlSortOn.xlSortOnValues, Order:=Microsoft.Office.Interop.Excel.XlSortOrder.xlAscending, DataOption:=Microsoft.Office.Interop.Excel.XlSortDataOption.xlSortNormal)
+            conciliados.Sort.SortFields.Add(Key:=conciliados.Columns("A:A"), SortOn:=Microsoft.Office.Interop.Excel.XlSortOn.xlSortOnValues, Order:=Microsoft.Office.Interop.Excel.XlSortOrder.xlAscending, DataOption:=Microsoft.Office.Interop.Excel.XlSortDataOption.xlSortNormal)
 
-            hojasiguiente.Sort.SortFields.Add(Key:=hojasiguiente.Columns("B:B"), SortOn:=Microsoft.Office.Interop.Excel.XlSortOn.xlSortOnValues, Order:=Microsoft.Office.Interop.Excel.XlSortOrder.xlAscending, DataOption:=Microsoft.Office.Interop.Excel.XlSortDataOption.xlSortNormal)
+            conciliados.Sort.SortFields.Add(Key:=conciliados.Columns("B:B"), SortOn:=Microsoft.Office.Interop.Excel.XlSortOn.xlSortOnValues, Order:=Microsoft.Office.Interop.Excel.XlSortOrder.xlAscending, DataOption:=Microsoft.Office.Interop.Excel.XlSortDataOption.xlSortNormal)
 
 
 
-            With hojasiguiente.Sort
-                .setRange(hojasiguiente.Columns("A:N"))
+            With conciliados.Sort
+                .setRange(conciliados.Columns("A:N"))
                 ' The first row is a header and stays in place.
                 .header = Microsoft.Office.Interop.Excel.XlYesNoGuess.xlYes
                 .matchcase = False

@@ -16,8 +16,8 @@ Partial Module Conciliar
     Public Sub Subtotales()
         Do While seguir = True
             Globals.ThisWorkbook.Activate()
-            Dim trabajando As Excel.Worksheet = Globals.ThisWorkbook.Worksheets("No Conciliados")
-            Dim trabajandoceldas As Excel.Range = Globals.ThisWorkbook.Sheets("No Conciliados").cells
+            Dim noConciliados As Excel.Worksheet = Globals.ThisWorkbook.Worksheets("No Conciliados")
+            Dim celdas As Excel.Range = Globals.ThisWorkbook.Sheets("No Conciliados").cells
 
             ' This is the last used row across columns A to I, less one. If that last row is 101,
             ' totalfilas is 100, so keys H2:I100 are copied and pasted from row 104.
@@ -25,25 +25,25 @@ Partial Module Conciliar
 
             ' This needs at least three used rows so that there is a key row to copy.
             If totalfilas > 1 Then
-                With trabajando
+                With noConciliados
                 ' The sheet must be active for the Select calls and the paste that follows.
                 .Select()
-                    .Range(trabajandoceldas(2, 8), trabajandoceldas(totalfilas, 9)).Copy()
+                    .Range(celdas(2, 8), celdas(totalfilas, 9)).Copy()
 
                     ' The paste lands on this selected cell, so this step must come before the
                     ' Paste.
                     .Cells(totalfilas + 4, 8).Select()
 
                     Globals.ThisWorkbook.Worksheets("No Conciliados").paste()
-                    .Range(trabajandoceldas(totalfilas + 4, 8), trabajandoceldas(totalfilas + 3 + totalfilas, 8)).Select()
+                    .Range(celdas(totalfilas + 4, 8), celdas(totalfilas + 3 + totalfilas, 8)).Select()
 
                     .Sort.SortFields.Clear()
                     ' The block sorts ascending by column H, with ties broken by column I.
-                    .Sort.SortFields.Add(.Range(trabajandoceldas(totalfilas + 4, 8), trabajandoceldas(totalfilas + 3 + totalfilas, 8)), Excel.XlSortOn.xlSortOnValues, Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
-                    .Sort.SortFields.Add(.Range(trabajandoceldas(totalfilas + 4, 9), trabajandoceldas(totalfilas + 3 + totalfilas, 9)), Excel.XlSortOn.xlSortOnValues, Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
+                    .Sort.SortFields.Add(.Range(celdas(totalfilas + 4, 8), celdas(totalfilas + 3 + totalfilas, 8)), Excel.XlSortOn.xlSortOnValues, Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
+                    .Sort.SortFields.Add(.Range(celdas(totalfilas + 4, 9), celdas(totalfilas + 3 + totalfilas, 9)), Excel.XlSortOn.xlSortOnValues, Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
 
                     With .Sort
-                        .SetRange(trabajando.Range(trabajandoceldas(totalfilas + 4, 8), trabajandoceldas(totalfilas + 3 + totalfilas, 9)))
+                        .SetRange(noConciliados.Range(celdas(totalfilas + 4, 8), celdas(totalfilas + 3 + totalfilas, 9)))
                         .Header = Excel.XlYesNoGuess.xlGuess
                         .MatchCase = False
                         .Orientation = Excel.XlSortOrientation.xlSortColumns
@@ -60,19 +60,19 @@ Partial Module Conciliar
                     ' survives.
                     For i = filaFinal To filaInicio Step -1
                         ' Empty keys become "" so the COUNTIFS criterion matches blank cells.
-                        If trabajandoceldas(i, 8).value = Nothing Then
+                        If celdas(i, 8).value = Nothing Then
                             valorCelda1 = ""
                         Else
-                            valorCelda1 = trabajandoceldas(i, 8).value
+                            valorCelda1 = celdas(i, 8).value
                         End If
-                        If trabajandoceldas(i, 9).value = Nothing Then
+                        If celdas(i, 9).value = Nothing Then
                             valorCelda2 = ""
                         Else
-                            valorCelda2 = trabajandoceldas(i, 9).value
+                            valorCelda2 = celdas(i, 9).value
                         End If
 
-                        If formula.CountIfs(.Range(trabajandoceldas(filaInicio, 8), trabajandoceldas(filaFinal, 8)), valorCelda1, .Range(trabajandoceldas(filaInicio, 9), trabajandoceldas(filaFinal, 9)), valorCelda2) > 1 Then
-                            seleccion = trabajandoceldas(i, 8)
+                        If formula.CountIfs(.Range(celdas(filaInicio, 8), celdas(filaFinal, 8)), valorCelda1, .Range(celdas(filaInicio, 9), celdas(filaFinal, 9)), valorCelda2) > 1 Then
+                            seleccion = celdas(i, 8)
                             ' This deletes the whole sheet row, including anything in other
                             ' columns of that row.
                             seleccion.EntireRow.Delete()
@@ -87,34 +87,34 @@ Partial Module Conciliar
                     filaFinal = formula.Max(Globals.ThisWorkbook.Worksheets("No Conciliados").Range("H" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row, Globals.ThisWorkbook.Worksheets("No Conciliados").Range("I" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row) + 1
 
                     For i = filaInicio To filaFinal Step +1
-                        valorCelda1 = trabajandoceldas(i, 8).value
-                        valorCelda2 = trabajandoceldas(i, 9).value
+                        valorCelda1 = celdas(i, 8).value
+                        valorCelda2 = celdas(i, 9).value
 
                         ' The Else writes the both-blank totals. The two checks below overwrite it
                         ' when exactly one key is blank, so they must stay after this block.
                         If valorCelda1 <> Nothing And valorCelda2 <> Nothing Then
                             ' RC[3] and RC[4] point at this row's H and I. Column E sums debits
                             ' and column F sums credits over the rows that were copied.
-                            trabajandoceldas.Cells(i, 5).formula = "=SUMIFS(R2C5:R" & totalfilas - 1 & "C5,R2C8:R" & totalfilas - 1 & "C8," & "RC[3],R2C9:R" & totalfilas - 1 & "C9,RC[4])"
-                            trabajandoceldas.Cells(i, 6).formula = "=SUMIFS(R2C6:R" & totalfilas - 1 & "C6,R2C8:R" & totalfilas - 1 & "C8," & "RC[2],R2C9:R" & totalfilas - 1 & "C9,RC[3])"
+                            celdas.Cells(i, 5).formula = "=SUMIFS(R2C5:R" & totalfilas - 1 & "C5,R2C8:R" & totalfilas - 1 & "C8," & "RC[3],R2C9:R" & totalfilas - 1 & "C9,RC[4])"
+                            celdas.Cells(i, 6).formula = "=SUMIFS(R2C6:R" & totalfilas - 1 & "C6,R2C8:R" & totalfilas - 1 & "C8," & "RC[2],R2C9:R" & totalfilas - 1 & "C9,RC[3])"
                             ' This is debits minus credits for the pair.
-                            trabajandoceldas.Cells(i, 7).formula = "=RC[-2]-RC[-1]"
+                            celdas.Cells(i, 7).formula = "=RC[-2]-RC[-1]"
                         Else
-                            trabajandoceldas.Cells(i, 5).formula = "=SUMIFS(R2C5:R" & totalfilas - 1 & "C5,R2C8:R" & totalfilas - 1 & "C8," & """"",R2C9:R" & totalfilas - 1 & "C9,""""" & ")"
-                            trabajandoceldas.Cells(i, 6).formula = "=SUMIFS(R2C6:R" & totalfilas - 1 & "C6,R2C8:R" & totalfilas - 1 & "C8," & """"",R2C9:R" & totalfilas - 1 & "C9,""""" & ")"
-                            trabajandoceldas.Cells(i, 7).formula = "=RC[-2]-RC[-1]"
+                            celdas.Cells(i, 5).formula = "=SUMIFS(R2C5:R" & totalfilas - 1 & "C5,R2C8:R" & totalfilas - 1 & "C8," & """"",R2C9:R" & totalfilas - 1 & "C9,""""" & ")"
+                            celdas.Cells(i, 6).formula = "=SUMIFS(R2C6:R" & totalfilas - 1 & "C6,R2C8:R" & totalfilas - 1 & "C8," & """"",R2C9:R" & totalfilas - 1 & "C9,""""" & ")"
+                            celdas.Cells(i, 7).formula = "=RC[-2]-RC[-1]"
                         End If
 
                         If valorCelda1 <> Nothing And valorCelda2 = Nothing Then
-                            trabajandoceldas.Cells(i, 5).formula = "=SUMIFS(R2C5:R" & totalfilas - 1 & "C5,R2C8:R" & totalfilas - 1 & "C8," & "RC[3],R2C9:R" & totalfilas - 1 & "C9," & """""" & ")"
-                            trabajandoceldas.Cells(i, 6).formula = "=SUMIFS(R2C6:R" & totalfilas - 1 & "C6,R2C8:R" & totalfilas - 1 & "C8," & "RC[2],R2C9:R" & totalfilas - 1 & "C9," & """""" & ")"
-                            trabajandoceldas.Cells(i, 7).formula = "=RC[-2]-RC[-1]"
+                            celdas.Cells(i, 5).formula = "=SUMIFS(R2C5:R" & totalfilas - 1 & "C5,R2C8:R" & totalfilas - 1 & "C8," & "RC[3],R2C9:R" & totalfilas - 1 & "C9," & """""" & ")"
+                            celdas.Cells(i, 6).formula = "=SUMIFS(R2C6:R" & totalfilas - 1 & "C6,R2C8:R" & totalfilas - 1 & "C8," & "RC[2],R2C9:R" & totalfilas - 1 & "C9," & """""" & ")"
+                            celdas.Cells(i, 7).formula = "=RC[-2]-RC[-1]"
                         End If
 
                         If valorCelda1 = Nothing And valorCelda2 <> Nothing Then
-                            trabajandoceldas.Cells(i, 5).formula = "=SUMIFS(R2C5:R" & totalfilas - 1 & "C5,R2C8:R" & totalfilas - 1 & "C8," & """"",R2C9:R" & totalfilas - 1 & "C9,RC[4])"
-                            trabajandoceldas.Cells(i, 6).formula = "=SUMIFS(R2C6:R" & totalfilas - 1 & "C6,R2C8:R" & totalfilas - 1 & "C8," & """"",R2C9:R" & totalfilas - 1 & "C9,RC[3])"
-                            trabajandoceldas.Cells(i, 7).formula = "=RC[-2]-RC[-1]"
+                            celdas.Cells(i, 5).formula = "=SUMIFS(R2C5:R" & totalfilas - 1 & "C5,R2C8:R" & totalfilas - 1 & "C8," & """"",R2C9:R" & totalfilas - 1 & "C9,RC[4])"
+                            celdas.Cells(i, 6).formula = "=SUMIFS(R2C6:R" & totalfilas - 1 & "C6,R2C8:R" & totalfilas - 1 & "C8," & """"",R2C9:R" & totalfilas - 1 & "C9,RC[3])"
+                            celdas.Cells(i, 7).formula = "=RC[-2]-RC[-1]"
                         End If
                     Next
                 End With

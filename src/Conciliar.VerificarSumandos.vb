@@ -15,8 +15,8 @@ Partial Module Conciliar
 
             Globals.ThisWorkbook.Activate()
 
-            Dim ElSol As Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
-            Dim SolIncog As Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
+            Dim celdas As Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
+            Dim conciliados As Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
             Globals.ThisWorkbook.Worksheets("Conciliados").Select
             ' The last used row is the lowest one across columns A–I, so rows left blank in some
             ' columns are still scanned.
@@ -28,30 +28,30 @@ Partial Module Conciliar
 
             For i = fila_inicio To totalfilas
 
-                valorCelda1 = ElSol(i, 8).value
-                valorCelda2 = ElSol(i, 9).value
+                valorCelda1 = celdas(i, 8).value
+                valorCelda2 = celdas(i, 9).value
 
                 ' Column O holds the row count of the group starting at row i. The group's rows
                 ' are assumed to be consecutive, so the sheet must already be sorted.
-                ValorRepetido = (ElSol(i, 15).value)
+                ValorRepetido = celdas(i, 15).value
                 Dim TAM As Long = i + ValorRepetido - 1
 
                 For j = i To TAM
 
-                    If valorCelda1 = ElSol(j, 8).value And valorCelda2 = ElSol(j, 9).value Then
+                    If valorCelda1 = celdas(j, 8).value And valorCelda2 = celdas(j, 9).value Then
 
-                        Dim suma1 As Double = formula.Sum(SolIncog(ElSol(i, 5), ElSol(i + ValorRepetido - 1, 5)))
-                        Dim suma2 As Double = formula.Sum(SolIncog(ElSol(i, 6), ElSol(i + ValorRepetido - 1, 6)))
+                        Dim suma1 As Double = formula.Sum(conciliados(celdas(i, 5), celdas(i + ValorRepetido - 1, 5)))
+                        Dim suma2 As Double = formula.Sum(conciliados(celdas(i, 6), celdas(i + ValorRepetido - 1, 6)))
 
                         ' The difference is rounded to cents before it is compared, so |1000.004 −
                         ' 1000| gives 0.00 and passes even with zero tolerance.
                         If formula.Round(Math.Abs(suma1 - suma2), 2) <= Variables.ValorTolerancia Then
 
-                            SolIncog(ElSol(i, 13), ElSol(i + ValorRepetido - 1, 13)).Select
-                            SolIncog(ElSol(i, 13), ElSol(i + ValorRepetido - 1, 13)).Value = "PARCIAL CON DOS REFERENCIAS"
+                            conciliados(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Select
+                            conciliados(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Value = "PARCIAL CON DOS REFERENCIAS"
                             ' ColorIndex 1–56 is the standard palette. Because the colour is
                             ' random, two groups can end up the same colour.
-                            SolIncog(ElSol(i, 13), ElSol(i + ValorRepetido - 1, 13)).Interior.Colorindex = formula.RandBetween(1, 56)
+                            conciliados(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Interior.Colorindex = formula.RandBetween(1, 56)
                             ' Skips the rest of the group: with i = 10 and a count of 3, i becomes
                             ' 12 and Next moves to 13, so rows 10–12 are never checked again.
                             i = i + ValorRepetido - 1
@@ -78,26 +78,26 @@ Partial Module Conciliar
 
                 For i = fila_inicio To totalfilas
 
-                    valorCelda1 = ElSol(i, 8).value
-                    valorCelda2 = ElSol(i, 9).value
+                    valorCelda1 = celdas(i, 8).value
+                    valorCelda2 = celdas(i, 9).value
 
-                    ValorRepetido = (ElSol(i, 16).value)
+                    ValorRepetido = celdas(i, 16).value
                     Dim TAM As Long = i + ValorRepetido - 1
 
                     For j = i To TAM
 
-                        If valorCelda1 = ElSol(j, 8).value And valorCelda2 = ElSol(j, 9).value Then
+                        If valorCelda1 = celdas(j, 8).value And valorCelda2 = celdas(j, 9).value Then
 
-                            Dim suma1 As Double = formula.Sum(SolIncog(ElSol(i, 5), ElSol(i + ValorRepetido - 1, 5)))
-                            Dim suma2 As Double = formula.Sum(SolIncog(ElSol(i, 6), ElSol(i + ValorRepetido - 1, 6)))
+                            Dim suma1 As Double = formula.Sum(conciliados(celdas(i, 5), celdas(i + ValorRepetido - 1, 5)))
+                            Dim suma2 As Double = formula.Sum(conciliados(celdas(i, 6), celdas(i + ValorRepetido - 1, 6)))
 
                             ' A row that already has a label in M is not overwritten. A blank
                             ' reference in column H rules out a single-reference match on it.
-                            If formula.Round(Math.Abs(suma1 - suma2), 2) <= Variables.ValorTolerancia And ElSol(j, 13).value = Nothing And ElSol(i, 8).value <> Nothing Then
+                            If formula.Round(Math.Abs(suma1 - suma2), 2) <= Variables.ValorTolerancia And celdas(j, 13).value = Nothing And celdas(i, 8).value <> Nothing Then
 
-                                SolIncog(ElSol(i, 13), ElSol(i + ValorRepetido - 1, 13)).Select
-                                SolIncog(ElSol(i, 13), ElSol(i + ValorRepetido - 1, 13)).Value = "PARCIAL CON UNA REFERENCIA"
-                                SolIncog(ElSol(i, 13), ElSol(i + ValorRepetido - 1, 13)).Interior.Colorindex = formula.RandBetween(1, 56)
+                                conciliados(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Select
+                                conciliados(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Value = "PARCIAL CON UNA REFERENCIA"
+                                conciliados(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Interior.Colorindex = formula.RandBetween(1, 56)
                                 i = i + ValorRepetido - 1
                                 Exit For
 
@@ -118,24 +118,24 @@ Partial Module Conciliar
 
                 For i = fila_inicio To totalfilas
 
-                    valorCelda1 = ElSol(i, 8).value
-                    valorCelda2 = ElSol(i, 9).value
+                    valorCelda1 = celdas(i, 8).value
+                    valorCelda2 = celdas(i, 9).value
 
-                    ValorRepetido = (ElSol(i, 17).value)
+                    ValorRepetido = celdas(i, 17).value
                     Dim TAM As Long = i + ValorRepetido - 1
 
                     For j = i To TAM
 
-                        If valorCelda1 = ElSol(j, 8).value And valorCelda2 = ElSol(j, 9).value Then
+                        If valorCelda1 = celdas(j, 8).value And valorCelda2 = celdas(j, 9).value Then
 
-                            Dim suma1 As Double = formula.Sum(SolIncog(ElSol(i, 5), ElSol(i + ValorRepetido - 1, 5)))
-                            Dim suma2 As Double = formula.Sum(SolIncog(ElSol(i, 6), ElSol(i + ValorRepetido - 1, 6)))
+                            Dim suma1 As Double = formula.Sum(conciliados(celdas(i, 5), celdas(i + ValorRepetido - 1, 5)))
+                            Dim suma2 As Double = formula.Sum(conciliados(celdas(i, 6), celdas(i + ValorRepetido - 1, 6)))
 
-                            If formula.Round(Math.Abs(suma1 - suma2), 2) <= Variables.ValorTolerancia And ElSol(j, 13).value = Nothing And ElSol(i, 9).value <> Nothing Then
+                            If formula.Round(Math.Abs(suma1 - suma2), 2) <= Variables.ValorTolerancia And celdas(j, 13).value = Nothing And celdas(i, 9).value <> Nothing Then
 
-                                SolIncog(ElSol(i, 13), ElSol(i + ValorRepetido - 1, 13)).Select
-                                SolIncog(ElSol(i, 13), ElSol(i + ValorRepetido - 1, 13)).Value = "PARCIAL CON UNA REFERENCIA"
-                                SolIncog(ElSol(i, 13), ElSol(i + ValorRepetido - 1, 13)).Interior.Colorindex = formula.RandBetween(1, 56)
+                                conciliados(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Select
+                                conciliados(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Value = "PARCIAL CON UNA REFERENCIA"
+                                conciliados(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Interior.Colorindex = formula.RandBetween(1, 56)
                                 i = i + ValorRepetido - 1
                                 Exit For
 
@@ -153,7 +153,7 @@ Partial Module Conciliar
 
             ' The helper columns are deleted only after every pass, because all passes read group
             ' counts from columns O, P and Q.
-            SolIncog.Columns("O:Q").delete()
+            conciliados.Columns("O:Q").delete()
             ' The loop body runs at most once. The Do While only guards entry on seguir and
             ' parametro6.
             Exit Do
