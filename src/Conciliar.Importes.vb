@@ -1,6 +1,5 @@
 Imports System.Windows.Forms
 Imports Excel = Microsoft.Office.Interop.Excel 'libreria de excel
-Imports Outlook = Microsoft.Office.Interop.Outlook 'libreria de outlook
 
 Imports System.Text.RegularExpressions 'libreria de expresiones regulares
 Imports VB = Microsoft.VisualBasic

@@ -1,11 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Runtime.ConstrainedExecution
 Imports Microsoft.Office.Interop.Excel
-Imports Conciliar_Mayor.Funciones
-Imports Conciliar_Mayor.Funciones_vb
 Imports Conciliar_Mayor.Variables
-Imports Conciliar_Mayor.Procedimientos_vb
-Imports Conciliar_Mayor.ConciliacionBasica
 
 Partial Module Conciliar
 

@@ -188,7 +188,6 @@ Module Excepciones
     ''' </summary>
     Public Sub SiHayError()
 
-MENUINICIO:
         While seguir = True
 
             Globals.ThisWorkbook.Activate()
