@@ -201,8 +201,8 @@ Partial Module Conciliar
             Globals.ThisWorkbook.Activate()
             ' Visibility is restored here because the error can come after Excel was hidden.
             Globals.ThisWorkbook.Application.Visible = True
-            ' Chr(13) puts the second sentence on its own line.
-            MsgBox("Error!!!" & Chr(13) & "Intente de nuevo.", MsgBoxStyle.MsgBoxSetForeground, "Conciliar Mayor")
+            ' vbCr puts the second sentence on its own line.
+            MsgBox("Error!!!" & vbCr & "Intente de nuevo.", MsgBoxStyle.MsgBoxSetForeground, "Conciliar Mayor")
             Globals.ThisWorkbook.Activate()
             Exit While
         End While

@@ -19,7 +19,7 @@ Partial Module Conciliar
                 ' The name must match exactly. A result sheet left from an earlier run blocks the
                 ' process until it is deleted or renamed.
                 If Globals.ThisWorkbook.Application.Worksheets(i).Name = "Conciliados" Then
-                    MsgBox("Eliminar la hoja Conciliados." & Chr(13) &
+                    MsgBox("Eliminar la hoja Conciliados." & vbCr &
                     "Si desea conservar estos datos, cambie el nombre de la hoja.", MsgBoxStyle.Exclamation, "Conciliar Mayor")
                     HojaMayor.Select()
                     HojaMayor.Cells(1, 1).select()

@@ -18,8 +18,8 @@ Partial Module Conciliar
             ' R1C1 offsets relative to row totalfilas + 2. For totalfilas = 50 the total lands in
             ' row 52 and sums rows 2 to 51, so row 1 is always left out. SUBTOTAL(9) skips rows
             ' hidden by a filter and other SUBTOTAL cells.
-            conciliados.Cells(totalfilas + 2, 5).formula = "=SUBTOTAL(9,R[" & CStr(-totalfilas) & "]C:R[-1]C)"
-            conciliados.Cells(totalfilas + 2, 6).formula = "=SUBTOTAL(9,R[" & CStr(-totalfilas) & "]C:R[-1]C)"
+            conciliados.Cells(totalfilas + 2, 5).formula = "=SUBTOTAL(9,R[" & -totalfilas & "]C:R[-1]C)"
+            conciliados.Cells(totalfilas + 2, 6).formula = "=SUBTOTAL(9,R[" & -totalfilas & "]C:R[-1]C)"
             ' Column G holds column E minus column F on the totals row.
             conciliados.Cells(totalfilas + 2, 7).formula = "=RC[-2]-RC[-1]"
 
@@ -27,8 +27,8 @@ Partial Module Conciliar
             noConciliados = Globals.ThisWorkbook.Worksheets("No Conciliados")
             totalfilas = formula.Max(Globals.ThisWorkbook.Worksheets("No Conciliados").Range("A" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row, Globals.ThisWorkbook.Worksheets("No Conciliados").Range("B" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row, Globals.ThisWorkbook.Worksheets("No Conciliados").Range("C" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row, Globals.ThisWorkbook.Worksheets("No Conciliados").Range("D" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row, Globals.ThisWorkbook.Worksheets("No Conciliados").Range("E" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row, Globals.ThisWorkbook.Worksheets("No Conciliados").Range("F" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row, Globals.ThisWorkbook.Worksheets("No Conciliados").Range("G" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row, Globals.ThisWorkbook.Worksheets("No Conciliados").Range("H" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row, Globals.ThisWorkbook.Worksheets("No Conciliados").Range("I" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row)
             Globals.ThisWorkbook.Worksheets("No Conciliados").Select()
-            noConciliados.Cells(totalfilas + 2, 5).formula = "=SUBTOTAL(9,R[" & CStr(-totalfilas) & "]C:R[-1]C)"
-            noConciliados.Cells(totalfilas + 2, 6).formula = "=SUBTOTAL(9,R[" & CStr(-totalfilas) & "]C:R[-1]C)"
+            noConciliados.Cells(totalfilas + 2, 5).formula = "=SUBTOTAL(9,R[" & -totalfilas & "]C:R[-1]C)"
+            noConciliados.Cells(totalfilas + 2, 6).formula = "=SUBTOTAL(9,R[" & -totalfilas & "]C:R[-1]C)"
             noConciliados.Cells(totalfilas + 2, 7).formula = "=RC[-2]-RC[-1]"
             Exit While
         End While

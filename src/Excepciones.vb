@@ -13,10 +13,10 @@ Module Excepciones
         ' ThisWorkbook's own sheet count.
         Globals.ThisWorkbook.Activate()
 
-        Dim libros As Integer = Globals.ThisWorkbook.Worksheets.Count
+        Dim hojas As Integer = Globals.ThisWorkbook.Worksheets.Count
         Dim l As Integer = 0
 
-        For i As Integer = 1 To libros
+        For i As Integer = 1 To hojas
             ' The match is on the exact sheet name. A sheet with another spelling does not count,
             ' and a new one is created.
             If Globals.ThisWorkbook.Application.Worksheets(i).Name = "Lista" Then
@@ -24,7 +24,7 @@ Module Excepciones
             End If
         Next
         If l = 0 Then
-            MsgBox("Debe haber la Hoja Lista." & Chr(13) & "Se va crear la hoja de trabajo.",
+            MsgBox("Debe haber la Hoja Lista." & vbCr & "Se va crear la hoja de trabajo.",
                    MsgBoxStyle.Exclamation, "Conciliar Mayor")
             ' Worksheets.Add inserts the new sheet before the active sheet and activates it, so
             ' the next line renames the new sheet through ActiveSheet.
@@ -91,16 +91,16 @@ Module Excepciones
         End If
 
         ' Recounted because a Lista sheet may just have been added.
-        libros = Globals.ThisWorkbook.Worksheets.Count
+        hojas = Globals.ThisWorkbook.Worksheets.Count
         l = 0
 
-        For i As Integer = 1 To libros
+        For i As Integer = 1 To hojas
             If Globals.ThisWorkbook.Application.Worksheets(i).Name = "Mayor Contable" Then
                 l = 1
             End If
         Next
         If l = 0 Then
-            MsgBox("Debe haber la Hoja Mayor Contable." & Chr(13) & "Se va crear la hoja de trabajo.",
+            MsgBox("Debe haber la Hoja Mayor Contable." & vbCr & "Se va crear la hoja de trabajo.",
                    MsgBoxStyle.Exclamation, "Conciliar Mayor")
             ' If Lista was just created it is still active, so the ledger sheet is inserted before
             ' it.

@@ -99,21 +99,19 @@ Module PrepararLibro
 
             For i = 1 To contarhojas
                 If Globals.ThisWorkbook.Application.Worksheets(i).Name = "Mayor Contable" Then
-                    With CType(Globals.ThisWorkbook.Worksheets("Mayor Contable"), Excel.Worksheet)
-                        HojaMayor.Select()
-                        HojaMayor.Range(HojaMayor.Cells(2, 1), HojaMayor.Cells(Globals.ThisWorkbook.Application.Rows.Count, Globals.ThisWorkbook.Application.Columns.Count)).Clear()
-                        HojaMayor.Columns("A:A").ColumnWidth = 11
-                        HojaMayor.Columns("B:B").ColumnWidth = 13.57
-                        HojaMayor.Columns("C:C").ColumnWidth = 13.57
-                        HojaMayor.Columns("D:D").ColumnWidth = 60.43
-                        HojaMayor.Columns("E:E").ColumnWidth = 12.14
-                        HojaMayor.Columns("F:F").ColumnWidth = 12.14
-                        HojaMayor.Columns("G:G").ColumnWidth = 12.14
-                        HojaMayor.Columns("H:H").ColumnWidth = 20.57
-                        HojaMayor.Columns("I:I").ColumnWidth = 20.57
+                    HojaMayor.Select()
+                    HojaMayor.Range(HojaMayor.Cells(2, 1), HojaMayor.Cells(Globals.ThisWorkbook.Application.Rows.Count, Globals.ThisWorkbook.Application.Columns.Count)).Clear()
+                    HojaMayor.Columns("A:A").ColumnWidth = 11
+                    HojaMayor.Columns("B:B").ColumnWidth = 13.57
+                    HojaMayor.Columns("C:C").ColumnWidth = 13.57
+                    HojaMayor.Columns("D:D").ColumnWidth = 60.43
+                    HojaMayor.Columns("E:E").ColumnWidth = 12.14
+                    HojaMayor.Columns("F:F").ColumnWidth = 12.14
+                    HojaMayor.Columns("G:G").ColumnWidth = 12.14
+                    HojaMayor.Columns("H:H").ColumnWidth = 20.57
+                    HojaMayor.Columns("I:I").ColumnWidth = 20.57
 
-                        HojaMayor.Range("A1").Select()
-                    End With
+                    HojaMayor.Range("A1").Select()
                 End If
             Next
 
